@@ -39,6 +39,7 @@ Public Class SendTests
         Using receiver As New Receiver(), program As New RunningProgram()
             Fill(program, receiver.Port)
             program.SetCell(0, 4, "cc@example.com")
+            program.SetCell(0, 5, "bcc1@example.com,bcc2@example.com")    'split 0: all in this one message
             program.SetCell(0, 7, "Sender Name")
             program.SetCell(0, 8, "Report")
             program.SetCell(0, 10, attachment)
@@ -54,6 +55,7 @@ Public Class SendTests
             Dim mail = Assert.Single(receiver.Mails())
             Assert.Contains("To: to1@example.com, to2@example.com" & vbLf, mail)
             Assert.Contains("Cc: cc@example.com" & vbLf, mail)
+            Assert.Equal({"to1@example.com", "to2@example.com", "cc@example.com", "bcc1@example.com", "bcc2@example.com"}, Receiver.Recipients(mail))
             Assert.Contains("From: ""Sender Name"" <from@example.com>" & vbLf, mail)
             Assert.Contains("Subject: Report" & vbLf, mail)
             Assert.Equal("本文です" & vbCrLf & "二行目", Receiver.Body(mail))

@@ -109,7 +109,6 @@ Public Class Sheet
     Protected Overrides Sub OnCellContentClick(e As DataGridViewCellEventArgs)
         MyBase.OnCellContentClick(e)
         If e.RowIndex >= 0 AndAlso TypeOf Me(e.ColumnIndex, e.RowIndex) Is DataGridViewButtonCell Then
-            CurrentCell = Me(e.ColumnIndex, e.RowIndex)
             RaiseEvent CellNotify(Me, New CellNotifyEventArgs(New Position(e.ColumnIndex, e.RowIndex), CellNotifyEvents.ButtonClicked))
         End If
     End Sub

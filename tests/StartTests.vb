@@ -34,6 +34,7 @@ Public Class StartTests
                                              program.Sheet.CellPosition = New GrapeCity.Win.ElTabelle.Position(0, 20)
                                              Return program.Sheet.CellValue
                                          End Function))
+            Assert.Equal(Tuple.Create(0, 3), program.Active())          'filling the sheet leaves the active cell on To
         End Using
     End Sub
 

@@ -14,6 +14,7 @@ Public Class Sheet
         EnableHeadersVisualStyles = False                       'row header colours show
         RowHeaders = New Headers(Me)
         ActiveCell = New ActiveCell(Me)
+        BindingContext = New BindingContext()                   'else Mono binds the grid at a choice cell's first Items, moving the active cell to (0, 0)
     End Sub
 
     Public ReadOnly Property RowHeaders As Headers

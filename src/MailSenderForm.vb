@@ -1373,6 +1373,7 @@ Partial Public Class MailSenderForm
                 '***ユーザ認証
                 If qCreUsr.TrimEnd <> "" Then
                     .Credentials = New System.Net.NetworkCredential(qCreUsr, qCrePwd)
+                    .EnableSsl = True                                       '認証情報はSTARTTLSの後に送る
 
                 End If
 
@@ -1383,12 +1384,15 @@ Partial Public Class MailSenderForm
                 nRetErr = .Number
                 qRetErr = .Description
             End With
+            mailMsg.Dispose()                                               '添付ファイルの解放
+            If mailSmtp IsNot Nothing Then mailSmtp.Dispose()
 
             Exit Function
         End Try
 
         '--送信完了--
         mailMsg.Dispose()
+        mailSmtp.Dispose()
 
         '[正常終了]
         b2Ret = True

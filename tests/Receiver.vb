@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 Imports System.Text.RegularExpressions
 
@@ -12,8 +13,26 @@ Friend Class Receiver
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Friend ReadOnly Port As Integer = FreePort()
 
-    Friend Sub New()
-        Server = Process.Start(New ProcessStartInfo("/usr/bin/python3", $"-m aiosmtpd -n -l 127.0.0.1:{Port} -c aiosmtpd.handlers.Mailbox {Folder}") With {.UseShellExecute = False})
+    ''' <summary>
+    ''' With a login, mail is taken only after STARTTLS and that login (aiosmtpd's command line has no login
+    ''' check: the default one, which refuses all, is swapped for one that takes this login alone). This process
+    ''' trusts the receiver's certificate until Dispose; the receiver also speaks the old TLS 1.0 of Mono's SmtpClient.
+    ''' </summary>
+    Friend Sub New(Optional login As String = Nothing, Optional password As String = Nothing)
+        Dim command = "-m aiosmtpd"
+        Dim options = ""
+        Dim start As New ProcessStartInfo("/usr/bin/python3") With {.UseShellExecute = False}
+        If login IsNot Nothing Then
+            RunningProgram.Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 1 -subj /CN=127.0.0.1 -keyout {Folder}.key -out {Folder}.crt")
+            Dim certificate As New X509Certificate2(Folder & ".crt")
+            ServicePointManager.ServerCertificateValidationCallback = Function(sender, presented, chain, errors) presented.Equals(certificate)
+            File.WriteAllText(Folder & ".cnf", String.Join(vbLf, "openssl_conf=o", "[o]", "ssl_conf=s", "[s]", "system_default=d", "[d]", "CipherString=DEFAULT@SECLEVEL=0", ""))
+            start.EnvironmentVariables("OPENSSL_CONF") = Folder & ".cnf"
+            command = $"-c ""import sys, aiosmtpd.main, aiosmtpd.smtp; aiosmtpd.smtp.login_always_fail = lambda mechanism, user, secret: (user, secret) == (b'{login}', b'{password}'); aiosmtpd.main.main(sys.argv[1:])"""
+            options = $"--tlscert {Folder}.crt --tlskey {Folder}.key "
+        End If
+        start.Arguments = $"{command} -n -l 127.0.0.1:{Port} {options}-c aiosmtpd.handlers.Mailbox {Folder}"
+        Server = Process.Start(start)
         RunningProgram.WaitFor(Function() If(Listening(), "", Nothing))
     End Sub
 
@@ -57,5 +76,6 @@ Friend Class Receiver
     Public Sub Dispose() Implements IDisposable.Dispose
         Server.Kill()
         Server.WaitForExit()
+        ServicePointManager.ServerCertificateValidationCallback = Nothing
     End Sub
 End Class

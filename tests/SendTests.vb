@@ -36,7 +36,7 @@ Public Class SendTests
         Dim attachment = Path.GetTempFileName()
         File.WriteAllText(attachment, "attached text")
 
-        Using receiver As New Receiver(), program As New RunningProgram()
+        Using receiver As New Receiver("user", "secret"), program As New RunningProgram()     'TLS and this login
             Fill(program, receiver.Port)
             program.SetCell(0, 4, "cc@example.com")
             program.SetCell(0, 5, "bcc1@example.com,bcc2@example.com")    'split 0: all in this one message

@@ -494,7 +494,7 @@ Partial Public Class MailSenderForm
     '   機能説明         ：
     '   備考             ：
     '---------------------------------------------------------------------------------------
-    Private Function b_FilTxtI(ByVal qFIl As String,
+    Private Function b_FilTxtI(ByVal qFil As String,
                                ByRef qRetTxt As String,
                                Optional ByRef nRetErr As Integer = 0,
                                Optional ByRef qRetErr As String = "") As Boolean
@@ -513,7 +513,7 @@ Partial Public Class MailSenderForm
         '■行の取得（文字列）
         qTxt = ""                                                           'テキスト
         Try
-            FileOpen(nFil, qFIl, OpenMode.Input)                            'ファイルオープン
+            FileOpen(nFil, qFil, OpenMode.Input)                            'ファイルオープン
 
             Do Until EOF(nFil)
                 qTxt &= LineInput(nFil) & vbCrLf                            'テキストフィールドを読み込む
@@ -544,7 +544,7 @@ Partial Public Class MailSenderForm
     '   機能説明         ：
     '   備考             ：
     '---------------------------------------------------------------------------------------
-    Private Function b_FilTxtO(ByVal qFIl As String,
+    Private Function b_FilTxtO(ByVal qFil As String,
                                ByVal qTxt As String,
                                Optional ByRef nRetErr As Integer = 0,
                                Optional ByRef qRetErr As String = "") As Boolean
@@ -559,7 +559,7 @@ Partial Public Class MailSenderForm
         nFil = FreeFile()                                                   'ファイルＮｏ.取得
 
         Try
-            FileOpen(nFil, qFIl, OpenMode.Output)                           'ファイルオープン
+            FileOpen(nFil, qFil, OpenMode.Output)                           'ファイルオープン
 
             PrintLine(nFil, qTxt)                                           '１行の追加
 
@@ -824,7 +824,7 @@ Partial Public Class MailSenderForm
         Dim qFilIni As String                                               'ＩＮＩファイル
 
         Dim qTxt As String                                                  'テキスト
-        Dim qXta As String                                                  'メッセージ
+        Dim qMsg As String                                                  'メッセージ
 
         '[初期設定]
         nCboDiv = 0
@@ -839,7 +839,7 @@ Partial Public Class MailSenderForm
         qCrePwd = ""
 
         qTxt = ""
-        qXta = ""
+        qMsg = ""
 
         '■アプリケーションパスの取得
         qPthApp = q_AppPth(True)
@@ -863,8 +863,8 @@ Partial Public Class MailSenderForm
 
         '■メール設定ＩＮＩファイルの値の取得
         If bMlx1_Import(qFilTmp, qTxt, nErr) = False Then
-            qXta = "メーラ設定時にエラーが発生しましたので、メールアドレスを取得できませんでした。" & "(" & nErr & ")"
-            MsgBox(qXta, vbCritical, qMsgNme)
+            qMsg = "メーラ設定時にエラーが発生しましたので、メールアドレスを取得できませんでした。" & "(" & nErr & ")"
+            MsgBox(qMsg, vbCritical, qMsgNme)
         Else
             Call a_XtaTxtSet(AddressSheet, 1, 6, qTxt)                      'アドレス
 
@@ -929,7 +929,7 @@ Partial Public Class MailSenderForm
     '   機能説明         ：
     '   備考             ：
     '---------------------------------------------------------------------------------------
-    Private Function bMlx1_Import(ByVal qFIl As String,
+    Private Function bMlx1_Import(ByVal qFil As String,
                                   ByRef qRetTxt As String,
                                   Optional ByRef nRetErr As Integer = 0,
                                   Optional ByRef qRetErr As String = "") As Boolean
@@ -948,7 +948,7 @@ Partial Public Class MailSenderForm
         '■行の取得（文字列）
         qTxt = ""                                                           'テキスト
         Try
-            FileOpen(nFil, qFIl, OpenMode.Input)                            'ファイルオープン
+            FileOpen(nFil, qFil, OpenMode.Input)                            'ファイルオープン
 
             Do Until EOF(nFil)
                 qTxt &= LineInput(nFil)                                     'テキストフィールドを読み込む
@@ -979,7 +979,7 @@ Partial Public Class MailSenderForm
     '   機能説明         ：
     '   備考             ：
     '---------------------------------------------------------------------------------------
-    Private Function bMlx1_IniI(ByVal qFIl As String,
+    Private Function bMlx1_IniI(ByVal qFil As String,
                                 ByRef qRetSmtp As String,
                                 ByRef qRetPort As String,
                                 ByRef qRetAdrTo As String,
@@ -1008,7 +1008,7 @@ Partial Public Class MailSenderForm
         qTxt = ""
 
         Try
-            FileOpen(nFil, qFIl, OpenMode.Input)                            'ファイルオープン
+            FileOpen(nFil, qFil, OpenMode.Input)                            'ファイルオープン
 
             Do Until EOF(nFil)
                 nCnt += 1
@@ -1099,7 +1099,7 @@ Partial Public Class MailSenderForm
         Dim qCreUsr As String                                               '認証用ＩＤ
         Dim qCrePwd As String                                               '認証用ＰＷ
 
-        Dim qMsgQ As String                                                 'ＩＮＩ出力データ
+        Dim qIniDat As String                                               'ＩＮＩ出力データ
 
         '[初期設定]
         b2Ret = False                                                       '初期値
@@ -1123,7 +1123,7 @@ Partial Public Class MailSenderForm
         qPrt = ""
         qCreUsr = ""                                                        '認証用ＩＤ
         qCrePwd = ""                                                        '認証用ＰＷ
-        qMsgQ = ""
+        qIniDat = ""
         qFilIni = q_AppPth(True) & z2FilIni
         qMsgNme = "■ " & z2Nme & " ■"
 
@@ -1173,9 +1173,9 @@ Partial Public Class MailSenderForm
             qBody = BodyTextBox.Text
 
             'ini書き込み
-            qMsgQ = qSmtp & vbCrLf & qAdrTo & vbCrLf & qAdrFrom & vbCrLf & qNmeFrom & vbCrLf &
+            qIniDat = qSmtp & vbCrLf & qAdrTo & vbCrLf & qAdrFrom & vbCrLf & qNmeFrom & vbCrLf &
                     qPrt & vbCrLf & nBccSuu.ToString & vbCrLf & qCreUsr & vbCrLf & EncryptPassword(qCrePwd, False)      'm20150422
-            b2Run = b_FilTxtO(qFilIni, qMsgQ)                                   'ファイル出力
+            b2Run = b_FilTxtO(qFilIni, qIniDat)                                 'ファイル出力
 
             '<<Ｂｃｃ　分割送信数>>
             If qAdrBcc <> "" Then

@@ -58,7 +58,7 @@ Partial Class MailSenderForm
         '
         Me.AddressSheet.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.AddressSheet.Data = CType(resources.GetObject("XtaMlx1.Data"), GrapeCity.Win.ElTabelle.SheetData)
+        Me.AddressSheet.Data = CType(resources.GetObject("AddressSheet.Data"), GrapeCity.Win.ElTabelle.SheetData)
         Me.AddressSheet.Location = New System.Drawing.Point(8, 64)
         Me.AddressSheet.Name = "AddressSheet"
         Me.AddressSheet.Size = New System.Drawing.Size(888, 300)

@@ -124,7 +124,7 @@ Partial Public Class MailSenderForm
                 "（常時接続以外の場合、ネット接続してください）" & vbCr & _
                 "" & vbCr & _
                 "よろしいですか？"
-        nRet = CInt(MsgBox(qMsgQ, vbQuestion + vbYesNo, qMsgNme))           '問い合わせ
+        nRet = MsgBox(qMsgQ, vbQuestion + vbYesNo, qMsgNme)                 '問い合わせ
         Select Case nRet
             Case vbNo                                                       '「いいえ」を選択
                 Exit Sub
@@ -371,17 +371,15 @@ Partial Public Class MailSenderForm
     '   備考             ：
     '---------------------------------------------------------------------------------------
     Private Sub a_XtaEdtIni(ByRef oXta As GrapeCity.Win.ElTabelle.Sheet)
-        Dim oGrd As GrapeCity.Win.ElTabelle.Sheet                           'スプレッド
 
         '[初期設定]
 
         '[列][行ヘッダーの設定]
 
-        oGrd = oXta
         '┌────────────────────┐
         '│[ 列ヘッダーの設定 ]　│
         '└────────────────────┘
-        With oGrd.ColumnHeaders
+        With oXta.ColumnHeaders
             .Style = GrapeCity.Win.ElTabelle.HeaderStyle.Office2007           'コラムヘッダーのスキン変更（Office2007形式）
             .GradientStyle = GrapeCity.Win.ElTabelle.GradientStyle.Vertical
             .GradientColors = New Color() {Color.WhiteSmoke, Color.DarkGray}
@@ -391,14 +389,14 @@ Partial Public Class MailSenderForm
         '┌──────────────────┐
         '│[ 行ヘッダーの設定 ]│
         '└──────────────────┘
-        With oGrd.RowHeaders
+        With oXta.RowHeaders
             .Style = GrapeCity.Win.ElTabelle.HeaderStyle.Office2007           '行ヘッダーのスキン変更（Office2007形式）
             .GradientStyle = GrapeCity.Win.ElTabelle.GradientStyle.Horizontal
             .GradientColors = New Color() {Color.WhiteSmoke, Color.DarkGray}
             .GradientDirection = GrapeCity.Win.ElTabelle.GradientDirection.Horizontal
         End With
 
-        With oGrd
+        With oXta
             .ActiveBorder = New GrapeCity.Win.ElTabelle.BorderLine(Color.Silver, GrapeCity.Win.ElTabelle.BorderLineStyle.Dotted)
             .AllowClipboard = True
             .ClipMode = GrapeCity.Win.ElTabelle.DataTransferMode.External
@@ -1030,7 +1028,7 @@ Partial Public Class MailSenderForm
                         qRetPort = LineInput(nFil)                          'ポート番号のデータを読み込む
 
                     Case 6                                                  'm20150422
-                        nRetCboDiv = n_Cchg(LineInput(nFil).ToString)       'Ｂｃｃ分割送信数の読み込み
+                        nRetCboDiv = n_Cchg(LineInput(nFil))                'Ｂｃｃ分割送信数の読み込み
 
                     Case 7
                         qRetCreUsr = LineInput(nFil)                        '認証ＩＤのデータを読み込む
@@ -1508,7 +1506,7 @@ Partial Public Class MailSenderForm
         Else
             'サイズがリサイズ後より大きい＝＞XORをとる
             For i = 0 To bytAryA.Length - 1
-                bytRet(c) = CByte(bytRet(c) Xor bytAryA(i))
+                bytRet(c) = bytRet(c) Xor bytAryA(i)
 
                 c = c + 1
                 If c >= bytRet.Length Then

@@ -1154,7 +1154,7 @@ Partial Public Class MailSenderForm
                 .CellPosition = New GrapeCity.Win.ElTabelle.Position(0, 8)
                 qSubject = .CellText                                            'データの取得
 
-                For i0 = 1 To 3
+                For i0 = 1 To z2AddS
                     .CellPosition = New GrapeCity.Win.ElTabelle.Position(0, 10 + i0 - 1)
                     qFilAdd(i0 - 1) = .CellText
                 Next i0
@@ -1348,7 +1348,7 @@ Partial Public Class MailSenderForm
                 .Body = qBody
 
                 '添付ファイル
-                For ii = 1 To 3
+                For ii = 1 To z2AddS
                     If qFilAddA(ii - 1) <> "" Then
                         .Attachments.Add(New System.Net.Mail.Attachment(qFilAddA(ii - 1)))
                     End If

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
-' Jobs 7 to 10: moving addresses, choosing attachments, cancel and close, the editing keys.
+' Moving addresses, choosing attachments, cancel and close, the editing keys.
 Public Class FormTests
     Public Sub New()
         RunningProgram.RemoveFiles()

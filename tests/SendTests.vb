@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Jobs 4 to 6: the input check, the send through a real SMTP receiver and the Bcc split.
+' The input check, the send through a real SMTP receiver and the Bcc split.
 Public Class SendTests
     Public Sub New()
         RunningProgram.RemoveFiles()

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Jobs 1 to 3: the start, the saved settings of mail.ini and the Bcc addresses of mail.tmp.
+' The start, the saved settings of mail.ini and the Bcc addresses of mail.tmp.
 Public Class StartTests
     Public Sub New()
         RunningProgram.RemoveFiles()
